@@ -1,0 +1,2 @@
+Partial Public Class UcIdent_TraceFieldDashboard
+End Class

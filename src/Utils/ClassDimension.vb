@@ -1,0 +1,52 @@
+Imports System.Collections.ObjectModel
+Imports System
+Imports System.Collections
+
+Namespace Utils
+''' <summary>
+''' Each dimension refers to at most three features and three datums, held as names.
+''' </summary>
+Public Class ClassDimension
+    Protected sID As String
+    Protected sFeat1 As String
+    Protected sFeat2 As String
+    Protected sFeat3 As String
+    Protected sDatum1 As String
+    Protected sDatum2 As String
+    Protected sDatum3 As String
+    Protected sDimensionType As String
+
+    Public Property ID() As String
+    Public Property Feat1() As String
+    Public Property Feat2() As String
+    Public Property Feat3() As String
+    Public Property Datum1() As String
+    Public Property Datum2() As String
+    Public Property Datum3() As String
+    Public Property DimensionType() As String
+
+    ''' <summary>
+    ''' Builds the text from the protected fields, as "id - type".
+    ''' </summary>
+    Public Overrides Function ToString() As String
+        Return String.Format("{0} - {1}", sID, sDimensionType)
+    End Function
+
+
+End Class
+
+Public Class CollectionDimensions
+    Inherits List(Of ClassDimension)
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' The base constructor copies the items, so later changes to the source do not affect this
+    ''' list.
+    ''' </summary>
+    Public Sub New(ByVal collection As ICollection(Of ClassDimension))
+        MyBase.New(collection)
+    End Sub
+End Class
+End Namespace
