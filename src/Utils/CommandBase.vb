@@ -5,7 +5,7 @@ Namespace Utils
 ''' Wraps an action and a can-execute delegate as an ICommand; this class never raises
 ''' CanExecuteChanged itself.
 ''' </summary>
-Public Class CommandBase
+Public Class RelayCommand
     Implements ICommand
 
     Private ReadOnly _action As Action(Of Object)
@@ -15,7 +15,13 @@ Public Class CommandBase
         Me._action = action
     End Sub
     ''' <summary>
-    ''' Initializes a new instance of the <see cref="CommandBase" /> class.
+    ''' A command made from the action alone can always execute.
+    ''' </summary>
+    Public Sub New(action As Action(Of Object))
+        Me.New(action, Function(o) True)
+    End Sub
+    ''' <summary>
+    ''' Initializes a new instance of the <see cref="RelayCommand" /> class.
     ''' </summary>
     ''' <param name="action">The action method to be used.</param>
     ''' <param name="canExecute">The delegate that decides whether the command can execute.</param>

@@ -209,7 +209,7 @@ Public Class PcDmisEnums
       End If
       Return ClassDimsList
     Catch ex As Exception
-      GetError.Do(ex, True, "DimensionCommand")
+      GetError.p(ex, True, "DimensionCommand")
     End Try
     Return New List(Of ClassDimension)
   End Function
@@ -250,7 +250,7 @@ Public Class PcDmisEnums
 
       End If
     Catch ex As Exception
-      GetError.Do(ex, True, "GetRefFeatID")
+      GetError.p(ex, True, "GetRefFeatID")
     End Try
     Return ""
   End Function
@@ -267,7 +267,7 @@ Public Class PcDmisEnums
       tmpVal = tmpVal.Replace(ChrW(8203), "")
       Return tmpVal
     Catch ex As Exception
-      GetError.Do(ex, True, sname)
+      GetError.p(ex, True, sname)
     End Try
     Return ""
 
@@ -423,7 +423,7 @@ Public Class PcDmisEnums
       Dim exString As String = ex.StackTrace
       If sname IsNot Nothing Then exString = "DIMENSION ERROR: " & sname & ControlChars.NewLine & ControlChars.NewLine & exString
 
-      GetError.Do(ex, True, "GetGeoTolValues")
+      GetError.p(ex, True, "GetGeoTolValues")
     End Try
     Return New List(Of ClassDimension)
   End Function
@@ -444,7 +444,7 @@ Public Class PcDmisEnums
         If retVal <> "" Then Return retVal
       End If
     Catch ex As Exception
-      GetError.Do(ex, True, "CheckVal")
+      GetError.p(ex, True, "CheckVal")
     End Try
     Return Nothing
   End Function
@@ -494,7 +494,7 @@ Public Class PcDmisEnums
       Return GeoParameters
     Catch ex As Exception
 
-      GetError.Do(ex, True, "GeoParamLesen")
+      GetError.p(ex, True, "GeoParamLesen")
     End Try
     Return Nothing
   End Function
@@ -559,7 +559,7 @@ Public Class PcDmisEnums
           Return ""
       End Select
     Catch ex As Exception
-      GetError.Do(ex, True, "GeoDimType")
+      GetError.p(ex, True, "GeoDimType")
     End Try
     Return ""
   End Function
@@ -575,7 +575,7 @@ Public Class PcDmisEnums
 
       End If
     Catch ex As Exception
-      GetError.Do(ex, True, "GetDFExten")
+      GetError.p(ex, True, "GetDFExten")
     End Try
     Return ""
 

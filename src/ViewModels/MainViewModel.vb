@@ -522,7 +522,7 @@ Public Class MainViewModel
                 CleanTarget_Execute(Nothing)
             End If
         Catch ex As Exception
-            GetError.ShowError(ex, True, "SendTrace_Execute")
+            GetError.p(ex, True, "SendTrace_Execute")
         End Try
 
     End Sub
@@ -547,9 +547,9 @@ Public Class MainViewModel
 
         Dim currentApp As Application = VM.View
 
-        ' The window closes only when the application object is an App. JobBeforeClosing runs
+        ' The window closes only when the application object is an Application. JobBeforeClosing runs
         ' before the main window closes.
-        If currentApp IsNot Nothing AndAlso TypeOf (currentApp) Is App Then
+        If currentApp IsNot Nothing AndAlso TypeOf (currentApp) Is Application Then
             JobBeforeClosing()
             currentApp.MainWindow?.Close()
 
@@ -582,7 +582,7 @@ Public Class MainViewModel
             End If
 
         Catch ex As Exception
-            GetError.ShowError(ex, True, "GetTracefields")
+            GetError.p(ex, True, "GetTracefields")
 
         End Try
 
