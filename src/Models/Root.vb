@@ -118,9 +118,10 @@ Namespace Models
         End Sub
 
         ''' <summary>
-        ''' This is a System.Drawing.Rectangle, so the bounds are integers.
+        ''' This is a System.Drawing.Rectangle, so the bounds are integers. A new settings file places an
+        ''' ordinary window.
         ''' </summary>
-        Public Property WinBounds As Rectangle
+        Public Property WinBounds As Rectangle = New Rectangle(100, 100, 1000, 650)
 
     End Class
 End Namespace

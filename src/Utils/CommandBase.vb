@@ -50,9 +50,19 @@ Public Class RelayCommand
     End Function
 
     ''' <summary>
-    ''' Raised when changes occur that affect whether the command should execute.
+    ''' Raised when changes occur that affect whether the command should execute. The handlers are
+    ''' handed to CommandManager.RequerySuggested, which WPF raises.
     ''' </summary>
-    Public Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
+    Public Custom Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
+        AddHandler(value As EventHandler)
+            AddHandler CommandManager.RequerySuggested, value
+        End AddHandler
+        RemoveHandler(value As EventHandler)
+            RemoveHandler CommandManager.RequerySuggested, value
+        End RemoveHandler
+        RaiseEvent(sender As Object, e As EventArgs)
+        End RaiseEvent
+    End Event
 
 End Class
 End Namespace
