@@ -6,6 +6,7 @@ Public Class GetErrorTests
     Private ReadOnly Box As New RecordingMessageBox
     Private ReadOnly Dir As String = TempFolder.Make()
     Private ReadOnly LogFile As String = Path.Combine(Dir, "Error_Tracefield Configurator.txt")
+    Private Const Header As String = "/// Debug for Tracefield Configurator ///"
 
     Public Sub New()
         Mdl_Functions.MessageBox = Box
@@ -27,5 +28,37 @@ Public Class GetErrorTests
 
         Assert.Empty(Box.Shown)
         Assert.Contains("routine not found", File.ReadAllText(LogFile))
+    End Sub
+
+    <Fact>
+    Public Sub LogHasHeaderAndOneLinePerError()
+        GetError.p(Thrown("first"), False)
+        GetError.p(Thrown("second"), False)
+
+        Dim lines = File.ReadAllLines(LogFile)
+        Assert.Equal(3, lines.Length)
+        Assert.Equal(Header, lines(0))
+        Assert.Contains("first", lines(1))
+        Assert.Contains("second", lines(2))
+    End Sub
+
+    <Fact>
+    Public Sub LogOverFiveMiBStartsAgain()
+        File.WriteAllText(LogFile, New String("x"c, 5 * 1024 * 1024 + 10))
+
+        GetError.p(Thrown("after"), False)
+
+        Dim lines = File.ReadAllLines(LogFile)
+        Assert.Equal(2, lines.Length)
+        Assert.Equal(Header, lines(0))
+    End Sub
+
+    <Fact>
+    Public Sub ShownErrorNamesTheProcedureAndTheMessage()
+        GetError.p(Thrown("no routine open"), True, "SendTrace_Execute")
+
+        Dim shown = Assert.Single(Box.Shown)
+        Assert.StartsWith("<SendTrace_Execute>", shown.Message)
+        Assert.Contains("no routine open", shown.Message)
     End Sub
 End Class
