@@ -261,7 +261,7 @@ Public Class MainViewModel
                             CurTraceValue = "0"
                         End If
                     Case "K8504"
-                        Dim xvalues = TraceTarget.Where(Function(c) c.KName Is CurTraceName).Select(Function(c) c.KValue).ToArray
+                        Dim xvalues = TraceTarget.Where(Function(c) c.KName = CurTraceName).Select(Function(c) c.KValue).ToArray
                         ' The K8504 value is one above the highest value already used for K8504,
                         ' or "0" when there is none. For example, existing "0", "1" and "3" give
                         ' "4". It is worked out once, so every dimension added in this run gets
