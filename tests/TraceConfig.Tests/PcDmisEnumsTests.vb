@@ -14,10 +14,6 @@ Public Class PcDmisEnumsTests
         Mdl_Functions.SettingsFile = Path.Combine(TempFolder.Make(), "Settings_TrConfigurator.json")
     End Sub
 
-    Private Shared Function Feature(id As String) As Command
-        Return New Command With {.Type = OBTYPE.CIRCLE_FEATURE, .ID = id, .DisplayID = id}
-    End Function
-
     Private Shared Function Dimension(type As OBTYPE, id As String, dimCmd As DimensionCmd) As Command
         Return New Command With {.Type = type, .ID = id, .DisplayID = id, .IsDimension = True, .DimensionCommand = dimCmd}
     End Function

@@ -10,10 +10,6 @@ Public Class PcdmisModuleTests
         Mdl_Functions.MessageBox = Box
     End Sub
 
-    Private Shared Function Feature(id As String) As Command
-        Return New Command With {.Type = OBTYPE.CIRCLE_FEATURE, .ID = id, .DisplayID = id}
-    End Function
-
     <Fact>
     Public Sub SymbolComesFromCommandTypeOrSegmentType()
         Dim tolerance = New Command With {.Type = OBTYPE.ISO_TOLERANCE_COMMAND}

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports PCDLRN
 Imports TraceConfig.Interfaces
 Imports Xunit
 
@@ -51,5 +52,14 @@ Public Module TempFolder
         Dim dir = Path.Combine(Path.GetTempPath(), "TraceConfigTests", Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Return dir
+    End Function
+End Module
+
+''' <summary>
+''' A measured feature that dimensions refer to.
+''' </summary>
+Public Module Features
+    Public Function Feature(id As String) As Command
+        Return New Command With {.Type = OBTYPE.CIRCLE_FEATURE, .ID = id, .DisplayID = id}
     End Function
 End Module
