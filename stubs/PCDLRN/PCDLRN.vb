@@ -58,7 +58,7 @@ Namespace PCDLRN
         ''' </summary>
         Public Function Add(type As OBTYPE, autoTrace As Boolean) As Command
             Dim cmd As New Command With {.Type = type}
-            If _insertAt < 0 OrElse _insertAt > _items.Count Then _insertAt = _items.Count
+            If _insertAt < 0 Then _insertAt = _items.Count
             _items.Insert(_insertAt, cmd)
             _insertAt += 1
             Return cmd
