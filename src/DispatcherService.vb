@@ -6,14 +6,14 @@ Public Class DispatcherService
     Implements IDispatcherService
 
     ''' <summary>
-    ''' Both methods target the calling thread's dispatcher, so they reach the UI only when
-    ''' called from the UI thread.
+    ''' Both methods target the application's dispatcher, so the action runs on the UI thread
+    ''' from whichever thread they are called.
     ''' </summary>
     Public Sub Invoke(ByVal action As Action) Implements IDispatcherService.Invoke
-        Dispatcher.CurrentDispatcher.Invoke(action)
+        Application.Current.Dispatcher.Invoke(action)
     End Sub
 
     Public Sub BeginInvoke(ByVal action As Action) Implements IDispatcherService.BeginInvoke
-        Dispatcher.CurrentDispatcher.BeginInvoke(action)
+        Application.Current.Dispatcher.BeginInvoke(action)
     End Sub
 End Class

@@ -161,7 +161,7 @@ Module Mdl_PCDMIS
             Case True
                 ' Drops bracket groups and appends the loop index: "DIM1[3]" with loopIndex 5
                 ' gives "DIM1[5]".
-                Dim CMtch As String = Regex.Replace(dimID, "\[[^\\s]*\]", "")
+                Dim CMtch As String = Regex.Replace(dimID, "\[[^\s\]]*\]", "")
                 Dim newID As String = $"{CMtch}[{loopIndex}]"
                 Return newID
             Case Else
@@ -170,7 +170,7 @@ Module Mdl_PCDMIS
     End Function
     Function GetFeat(feat As String) As String
         ' Same bracket removal as GetID; Nothing passes through.
-        Return If(feat IsNot Nothing, Regex.Replace(feat, "\[[^\\s]*\]", ""), Nothing)
+        Return If(feat IsNot Nothing, Regex.Replace(feat, "\[[^\s\]]*\]", ""), Nothing)
     End Function
     Function GetSymbol(cmmd As Command, Optional isGeo As Boolean = False) As String
         Try
@@ -343,11 +343,10 @@ Module Mdl_PCDMIS
                 Dim cmdIndex = SelectedCmd.Index - 1
                 Dim cmdFrstTraceIndex = cmdIndex
                 Pcd.Cmd = Pcd.Command(cmdIndex).Cmd
-                ' The condition tests the command loaded on the previous pass. The walk therefore
-                ' stops on the first command above the dimension that is not a trace field, move
-                ' or comment, or on the trace field whose name matches target.KName.
+                ' The walk stops on the first command above the dimension that is not a trace
+                ' field, move or comment, or on the trace field whose name matches target.KName.
+                ' Either way cmdIndex is the position of Pcd.Cmd.
                 While Pcd.Cmd.IsTraceField OrElse Pcd.Cmd.IsMove OrElse Pcd.Cmd.IsComment
-                    Pcd.Cmd = Pcd.Command(cmdIndex).Cmd
                     If Pcd.Cmd.IsTraceField Then
                         If Not isTraceFound Then
                             isTraceFound = True
@@ -360,6 +359,7 @@ Module Mdl_PCDMIS
                         End If
                     End If
                     cmdIndex -= 1
+                    Pcd.Cmd = Pcd.Command(cmdIndex).Cmd
                 End While
                 If isTraceFound Then
                     ' A trace field with the same name is reused: its fields are overwritten below
@@ -485,7 +485,7 @@ Module Mdl_PCDMIS
                             Select Case Pcd.Cmd.Type
                                 Case 1302, 1303
                                     PcdDimCmd = PcDmis.DimensionCommand(Pcd.Cmd)
-                                    If PcdDimCmd IsNot Nothing Then
+                                    If PcdDimCmd?.Count > 0 Then
                                         ' Only the last entry returned for the command supplies
                                         ' features and datums.
                                         Dim lastDim = PcdDimCmd(PcdDimCmd.Count - 1)
@@ -508,7 +508,7 @@ Module Mdl_PCDMIS
                                 ' Datum names are stored without "(*)" and bracket groups, and
                                 ' each only once: "A(*)" becomes "A".
                                 e = e?.Replace("(*)", "")
-                                e = Regex.Replace(e, "\[[^\\s]*\]", "")
+                                e = Regex.Replace(e, "\[[^\s\]]*\]", "")
                                 If Not cmdPcd.Datums.Contains(e) Then cmdPcd.Datums.Add(e)
                             Next
                             ' Feature and Datum stay Nothing when the lists are empty.

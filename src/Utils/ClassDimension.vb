@@ -26,10 +26,10 @@ Public Class ClassDimension
     Public Property DimensionType() As String
 
     ''' <summary>
-    ''' Builds the text from the protected fields, as "id - type".
+    ''' Builds the text from the properties, as "id - type".
     ''' </summary>
     Public Overrides Function ToString() As String
-        Return String.Format("{0} - {1}", sID, sDimensionType)
+        Return String.Format("{0} - {1}", ID, DimensionType)
     End Function
 
 

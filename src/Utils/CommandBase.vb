@@ -13,6 +13,7 @@ Public Class RelayCommand
 
     Public Sub New(action As Action(Of Object), v As Boolean)
         Me._action = action
+        Me._canExecute = Function(o) v
     End Sub
     ''' <summary>
     ''' A command made from the action alone can always execute.

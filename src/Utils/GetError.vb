@@ -18,8 +18,8 @@ Module GetError
         Dim prgName As String = "Tracefield Configurator"
         Try
             ' The slashes in the format are the culture's date separator, so under de-DE they come
-            ' out as dots.
-            Dim datum As String = Date.Now.ToString("MM/dd/yyyy HH:mm:ss", New CultureInfo(UICulture))
+            ' out as dots. Before UICulture is set, en-US is used, as in CanLoad.
+            Dim datum As String = Date.Now.ToString("MM/dd/yyyy HH:mm:ss", New CultureInfo(If(UICulture, "en-US")))
             Dim stackInfo As String = exception.StackTrace.ToString
             If stackInfo.Contains("\"c) Then
                 stackInfo = ($" ({stackInfo.Remove(0, stackInfo.LastIndexOf("\"c) + 1)})").Replace(vbNewLine, "")

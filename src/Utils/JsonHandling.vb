@@ -6,7 +6,8 @@ Public Module JsonHandling
 
     ''' <summary>
     ''' A missing file, or getDefault True, writes default settings to sFile and overwrites any
-    ''' existing file. After any caught failure a message is shown and Nothing is returned.
+    ''' existing file. A file that is not valid JSON is shown and then replaced with defaults, as
+    ''' an empty one is. After any other caught failure a message is shown and Nothing is returned.
     ''' </summary>
     Public Function GetAppSettings(sFile As String, Optional getDefault As Boolean = False) As Models.Settings
         Dim ThisMethod As String = (New StackTrace).GetFrame(0).GetMethod.Name
@@ -27,6 +28,9 @@ Public Module JsonHandling
             Mdl_Functions.MessageBox.Show(uax.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Error)
         Catch ex As IO.FileNotFoundException
             Mdl_Functions.MessageBox.Show(ex.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Error)
+        Catch ex As JsonException
+            Mdl_Functions.MessageBox.Show(ex.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Error)
+            Return GetAppSettings(sFile, True)
         Catch ex As Exception
             Mdl_Functions.MessageBox.Show(ex.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Error)
         End Try

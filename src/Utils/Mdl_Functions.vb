@@ -27,6 +27,11 @@ Module Mdl_Functions
 
     Public StartParameter As Dictionary(Of String, String)
 
+    ''' <summary>
+    ''' Held for the life of the program, so the single-instance mutex is never collected.
+    ''' </summary>
+    Private appMutex As Mutex
+
     Public Function IsAdmin() As Boolean
         Dim identity As WindowsIdentity = WindowsIdentity.GetCurrent()
         Dim principal = New WindowsPrincipal(identity)
@@ -71,7 +76,7 @@ Module Mdl_Functions
             Dim IsAppAlreadyRunning As Boolean = False
             ' The third argument receives createdNew. False means another instance already owns
             ' the mutex, so loading stops.
-            Dim appMutex As New Mutex(True, "Tracefield Configurator", IsAppAlreadyRunning)
+            appMutex = New Mutex(True, "Tracefield Configurator", IsAppAlreadyRunning)
             If IsAppAlreadyRunning = False Then
                 Return False
             End If

@@ -164,21 +164,26 @@ Public Class MainViewModel
         ' cannot overlap.
         IsBusy = True
 
-        Pcd = New ClsPcd
+        Try
+            Pcd = New ClsPcd
 
-        ' Targets are cleared before the new dimensions load, so no target can refer to an earlier
-        ' load.
-        TraceTarget = New ObservableCollection(Of ClsTarget)
+            ' Targets are cleared before the new dimensions load, so no target can refer to an
+            ' earlier load.
+            TraceTarget = New ObservableCollection(Of ClsTarget)
 
-        ' GetPcdValues().Result runs on a thread-pool thread, so the wait blocks that thread and
-        ' not the UI thread while the dimensions are read.
-        DimensionsSource = Await Task.Run(Function() GetPcdValues().Result)
-        LcvDimensionsSource = New ListCollectionView(DimensionsSource)
+            ' GetPcdValues().Result runs on a thread-pool thread, so the wait blocks that thread and
+            ' not the UI thread while the dimensions are read.
+            DimensionsSource = Await Task.Run(Function() GetPcdValues().Result)
+            LcvDimensionsSource = New ListCollectionView(DimensionsSource)
 
-        'Reset
-        SelectedSourceItem = Nothing
-
-        IsBusy = False
+            'Reset
+            SelectedSourceItem = Nothing
+        Catch ex As Exception
+            ' A failed read is shown, and loading and sending are enabled again.
+            GetError.p(ex, True, "AddSource_Execute")
+        Finally
+            IsBusy = False
+        End Try
 
     End Sub
 
@@ -238,10 +243,12 @@ Public Class MainViewModel
     Private _SelectedSourceItems As List(Of ClsSource)
     Public ReadOnly Property SelectedSourceItems As List(Of ClsSource)
         Get
-            ' When DimensionsSource is Nothing or empty, the list from the last non-empty read is
-            ' returned. Before any such read this is Nothing.
+            ' When DimensionsSource is Nothing or empty, for example after the routine changed,
+            ' this is Nothing, so no selection from an earlier read is used.
             If DimensionsSource?.Count > 0 Then
                 _SelectedSourceItems = DimensionsSource.Where(Function(x) x.IsItemSelected).ToList
+            Else
+                _SelectedSourceItems = Nothing
             End If
             Return _SelectedSourceItems
         End Get

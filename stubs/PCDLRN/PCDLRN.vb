@@ -76,7 +76,10 @@ Namespace PCDLRN
         End Sub
 
         Public Property Type As OBTYPE
-        Public Property ID As String
+        ''' <summary>
+        ''' A command without an ID, such as a comment or a new trace field, reads as "".
+        ''' </summary>
+        Public Property ID As String = ""
         Public Property DisplayID As String
         Public Property IsDimension As Boolean
         Public Property IsFCFCommand As Boolean

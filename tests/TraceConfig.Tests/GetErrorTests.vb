@@ -31,6 +31,16 @@ Public Class GetErrorTests
     End Sub
 
     <Fact>
+    Public Sub ErrorBeforeTheCultureIsSetIsStillLogged()
+        Mdl_Functions.UICulture = Nothing
+
+        GetError.p(Thrown("settings could not be loaded"), False)
+
+        Assert.Empty(Box.Shown)
+        Assert.Contains("settings could not be loaded", File.ReadAllText(LogFile))
+    End Sub
+
+    <Fact>
     Public Sub LogHasHeaderAndOneLinePerError()
         GetError.p(Thrown("first"), False)
         GetError.p(Thrown("second"), False)

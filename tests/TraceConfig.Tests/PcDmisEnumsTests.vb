@@ -44,6 +44,7 @@ Public Class PcDmisEnumsTests
         Assert.Equal("CIR1", d.Feat1)
         Assert.Equal({"A", "B", Nothing}, {d.Datum1, d.Datum2, d.Datum3})
         Assert.Equal("DIMENSION_X_LOCATION", d.DimensionType)
+        Assert.Equal("LOC1 - DIMENSION_X_LOCATION", d.ToString())
     End Sub
 
     <Fact>

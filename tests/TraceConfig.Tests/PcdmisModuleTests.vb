@@ -1,4 +1,6 @@
+Imports System.Reflection
 Imports PCDLRN
+Imports TraceConfig.Models
 Imports TraceConfig.Utils
 Imports Xunit
 
@@ -54,5 +56,25 @@ Public Class PcdmisModuleTests
         Mdl_PCDMIS.AddRefFeatures(dimension, cached)
 
         Assert.Equal({"PLN1", "CIR1"}, cached.Feats)
+    End Sub
+
+    <Fact>
+    Public Sub TraceFieldWrittenAboveACommentIsReusedWhenSentAgain()
+        Dim part As New PartProgram
+        part.Commands.Add(OBTYPE.CIRCLE_FEATURE, False).ID = "CIR1"
+        part.Commands.Add(OBTYPE.CIRCLE_FEATURE, False).IsComment = True
+        part.Commands.Add(OBTYPE.DIMENSION_2D_DISTANCE, False).ID = "DIST1"
+        Mdl_Functions.Pcd.Cmds = part.Commands
+        For i = 1 To part.Commands.Count
+            Mdl_Functions.Pcd.Command.Add(New PcdCmd With {.Cmd = part.Commands.Item(i), .ID = part.Commands.Item(i).ID, .Index = i - 1})
+        Next
+        Dim send = GetType(Mdl_PCDMIS).GetMethod("SendTraceToPcd", BindingFlags.NonPublic Or BindingFlags.Static)
+
+        For Each value In {"1", "2"}
+            Assert.True(send.Invoke(Nothing, {New ClsTarget With {.Dimension = "DIST1", .KName = "K8504", .KValue = value}}))
+        Next
+
+        Dim traces = Enumerable.Range(1, part.Commands.Count).Select(Function(i) part.Commands.Item(i)).Where(Function(c) c.IsTraceField)
+        Assert.Equal("2", Assert.Single(traces).GetText(ENUM_FIELD_TYPES.TRACE_VALUE, 0))
     End Sub
 End Class
