@@ -310,7 +310,6 @@ Module Mdl_PCDMIS
         Return ""
     End Function
     Sub SendTraceField()
-        Dim mtdNAme = (New StackTrace).GetFrame(0).GetMethod.Name
         Try
             If VM.TraceTarget?.Count > 0 AndAlso RoutineConnected() Then
                 ChangeCulture("en-US")
@@ -332,7 +331,6 @@ Module Mdl_PCDMIS
         End Try
     End Sub
     Private Function SendTraceToPcd(target As Models.ClsTarget) As Boolean
-        Dim mtdNAme = (New StackTrace).GetFrame(0).GetMethod.Name
         Dim isNameFound As Boolean = False
         Dim isTraceFound As Boolean = False
         Try
@@ -399,7 +397,6 @@ Module Mdl_PCDMIS
     ''' before calling.
     ''' </summary>
     Private Sub AdjustPcdCommandList(cmd As Command, index As Integer)
-        Dim mtdNAme = (New StackTrace).GetFrame(0).GetMethod.Name
         Try
             Dim UIDHi As Integer
             Dim UIDLo As Integer
@@ -438,7 +435,6 @@ Module Mdl_PCDMIS
         End Try
     End Sub
     Async Function GetPcdValues() As Task(Of ObservableCollection(Of Models.ClsSource))
-        Dim mtdNAme = (New StackTrace).GetFrame(0).GetMethod.Name
         Try
             If PcdIsRunning() AndAlso RoutineConnected() Then
                 Pcd.App.Visible = False

@@ -7,15 +7,6 @@ Namespace Utils
 ''' Each dimension refers to at most three features and three datums, held as names.
 ''' </summary>
 Public Class ClassDimension
-    Protected sID As String
-    Protected sFeat1 As String
-    Protected sFeat2 As String
-    Protected sFeat3 As String
-    Protected sDatum1 As String
-    Protected sDatum2 As String
-    Protected sDatum3 As String
-    Protected sDimensionType As String
-
     Public Property ID() As String
     Public Property Feat1() As String
     Public Property Feat2() As String

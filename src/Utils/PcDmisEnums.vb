@@ -40,7 +40,6 @@ Public Class PcDmisEnums
   ''' </summary>
   Public Function DimensionCommand(ByVal cmmd As PCDLRN.Command) As List(Of ClassDimension)
 
-    Dim sname As String = New StackTrace().GetFrame(0).GetMethod().Name
     Try
       Dim ClassDimsList As New List(Of ClassDimension)
 
@@ -217,7 +216,6 @@ Public Class PcDmisEnums
   ''' Returns "" when the command is Nothing, has no referenced feature at RefIdIndex, or throws.
   ''' </summary>
   Private Shared Function GetRefFeatID(PcdCmd As PCDLRN.Command, ByVal RefIdIndex As Integer) As String
-    Dim sname As String = New StackTrace().GetFrame(0).GetMethod().Name
     Try
       If PcdCmd IsNot Nothing Then
         Select Case PcdCmd.Type
@@ -279,9 +277,7 @@ Public Class PcDmisEnums
   ''' empty list.
   ''' </summary>
   Private Function GetGeoTolValues(ByVal Cmmd As PCDLRN.Command, UseSize As Boolean, Optional UseDatum As Boolean = False, Optional UseSegment As Boolean = False, Optional UseGeoSummary As Boolean = False, Optional UseProfileSegment As Boolean = False) As List(Of ClassDimension)
-    Dim sname As String = Nothing
     Try
-      Dim ThreeDMulti As Boolean = False
       GeoParameters = GeoParamLesen(Cmmd)
       Dim ClassDimsList As New List(Of ClassDimension)
       Dim ClassDimension As New ClassDimension
@@ -302,7 +298,6 @@ Public Class PcDmisEnums
               dfExt = GetDFExten(Cmmd, dimCnt)
 
               .ID = Cmmd.DisplayID
-              sname = .ID
               .Feat1 = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.MODIFIER_LIST, i + dfCnt, "SIZE")
               .DimensionType = "DIMENSION_TRUE_DF_LOCATION"
             End With
@@ -315,7 +310,6 @@ Public Class PcDmisEnums
                 dfExt = GetDFExten(Cmmd, dimCnt)
 
                 .ID = Cmmd.DisplayID
-                sname = .ID
                 .Feat1 = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.MODIFIER_LIST, i + dfCnt, "SIZE")
                 .DimensionType = "DIMENSION_TRUE_DF_LOCATION"
               End With
@@ -332,7 +326,6 @@ Public Class PcDmisEnums
             ClassDimension = New ClassDimension
             With ClassDimension
               .ID = Cmmd.DisplayID
-              sname = .ID
               .Feat1 = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.DATUM_FOS_FEATNAME, i, "SIZE")
               ' Gives D1 to D3 types. A fourth datum or more gets an empty DimensionType.
               .DimensionType = TypeGeoPos("D" & i)
@@ -349,7 +342,6 @@ Public Class PcDmisEnums
             ClassDimension = New ClassDimension
             With ClassDimension
               .ID = Cmmd.DisplayID
-              sname = .ID
 
               .Feat1 = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.REF_ID, e, "SEG=" & s)
               .Datum1 = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.DATUM_ID, 1, "SEG=" & s)
@@ -374,7 +366,6 @@ Public Class PcDmisEnums
                 ClassDimension = New ClassDimension
                 With ClassDimension
                   .ID = Cmmd.DisplayID
-                  sname = .ID
                   .Feat1 = GetFeatID(Cmmd, e, s)
                   Dim axis = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.REPORT_LABEL_AXIS, e, "SEG=" & s).Split(ControlChars.Lf)(a)
 
@@ -389,7 +380,6 @@ Public Class PcDmisEnums
                       .Datum2 = CheckVal(Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.DATUM_ID, 2, "SEG=" & s))
                       .Datum3 = CheckVal(Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.DATUM_ID, 3, "SEG=" & s))
                       .DimensionType = GeoDimType(Cmmd)
-                      ThreeDMulti = True
                   End Select
 
                 End With
@@ -405,7 +395,6 @@ Public Class PcDmisEnums
             ClassDimension = New ClassDimension
             With ClassDimension
               .ID = Cmmd.DisplayID
-              sname = .ID
               ' Every element gets the first referenced feature, not a per-element one.
               .Feat1 = GetRefFeatID(Cmmd, 1)
               .Datum1 = Cmmd.GetTextEx(PCDLRN.ENUM_FIELD_TYPES.DATUM_ID, 1, "SEG=" & s)
@@ -420,8 +409,6 @@ Public Class PcDmisEnums
       End If
       Return ClassDimsList
     Catch ex As Exception
-      Dim exString As String = ex.StackTrace
-      If sname IsNot Nothing Then exString = "DIMENSION ERROR: " & sname & ControlChars.NewLine & ControlChars.NewLine & exString
 
       GetError.p(ex, True, "GetGeoTolValues")
     End Try
@@ -433,7 +420,6 @@ Public Class PcDmisEnums
   ''' </summary>
   Private Shared Function CheckVal(ByVal sVal As Object) As String
     Dim IsString As Boolean = True
-    Dim sname As String = New StackTrace().GetFrame(0).GetMethod().Name
     Try
 
       If IsNumeric(sVal) = IsString Then
@@ -455,7 +441,6 @@ Public Class PcDmisEnums
   ''' records are made.
   ''' </summary>
   Private Function GeoParamLesen(ByVal cmmd As PCDLRN.Command) As GeoStructur
-    Dim sname As String = New StackTrace().GetFrame(0).GetMethod().Name
     Try
       With GeoParameters
         Dim value As String = ""
@@ -566,7 +551,6 @@ Public Class PcDmisEnums
 
 
   Private Shared Function GetDFExten(ByRef PcdCmd As PCDLRN.Command, ByVal x As Integer) As String
-    Dim sname As String = New StackTrace().GetFrame(0).GetMethod().Name
     Try
 
       If PcdCmd IsNot Nothing Then

@@ -358,10 +358,10 @@ Public Class MainViewModel
 
             ' ToList takes a copy of the selection first, so removing items does not change the
             ' sequence being enumerated.
-            Dim removed As Boolean = TraceTarget.Where(Function(x) x.IsItemSelected).ToList.All(Function(y) As Boolean
-                                                                                                    Return TraceTarget.Remove(y)
+            TraceTarget.Where(Function(x) x.IsItemSelected).ToList.All(Function(y) As Boolean
+                                                                           Return TraceTarget.Remove(y)
 
-                                                                                                End Function)
+                                                                       End Function)
 
         End If
 
