@@ -47,7 +47,7 @@ Module Mdl_PCDMIS
                 End If
                 Return PcdIsRunning()
             End If
-        Catch ex As Exception : GetError.p(ex, True, "EqualUserPrivileg")
+        Catch ex As Exception : GetError.Report(ex, True, "EqualUserPrivileg")
         End Try
         Return False
     End Function
@@ -94,7 +94,7 @@ Module Mdl_PCDMIS
                 Pcd.Part = Pcd.App?.ActivePartProgram
                 Return Pcd.Part IsNot Nothing
             End If
-        Catch ex As Exception : GetError.p(ex, True, "RoutineConnected")
+        Catch ex As Exception : GetError.Report(ex, True, "RoutineConnected")
         Finally
             ' VM.Routine is refreshed on every path and is Nothing when no routine is open.
             VM.Routine = If(Pcd?.Part IsNot Nothing, Pcd.Part.FullName, Nothing)
@@ -112,7 +112,7 @@ Module Mdl_PCDMIS
             ' Symbol is taken from Pcd.Cmd, not cmmd, so callers set Pcd.Cmd to the same command
             ' first.
             pcdCmd.Symbol = GetSymbol(Pcd.Cmd)
-        Catch ex As Exception : GetError.p(ex, True, "AddRefFeatures")
+        Catch ex As Exception : GetError.Report(ex, True, "AddRefFeatures")
         End Try
     End Sub
     Function ReferenceIdAdv(rID As String) As String
@@ -304,7 +304,7 @@ Module Mdl_PCDMIS
                     End Select
                 End If
             End If
-        Catch ex As Exception : GetError.p(ex, True, "GetSymbol")
+        Catch ex As Exception : GetError.Report(ex, True, "GetSymbol")
         End Try
         ' Unknown types, Nothing and read errors all give an empty symbol.
         Return ""
@@ -323,7 +323,7 @@ Module Mdl_PCDMIS
                 Pcd.Part.RefreshPart()
             End If
         Catch ex As Exception
-            GetError.p(ex, True, "SendTraceField")
+            GetError.Report(ex, True, "SendTraceField")
         Finally
             ' Visibility and culture are restored even when writing fails.
             If Pcd?.App IsNot Nothing Then Pcd.App.Visible = True
@@ -386,7 +386,7 @@ Module Mdl_PCDMIS
                 Pcd.Cmd.PutText(target.KValue, ENUM_FIELD_TYPES.TRACE_VALUE, 0)
                 Return True
             End If
-        Catch ex As Exception : GetError.p(ex, True, "SendTraceToPcd")
+        Catch ex As Exception : GetError.Report(ex, True, "SendTraceToPcd")
         End Try
         Return False
     End Function
@@ -411,7 +411,7 @@ Module Mdl_PCDMIS
                     End With
                 Next
             End If
-        Catch ex As Exception : GetError.p(ex, True, "AdjustPcdCommandList")
+        Catch ex As Exception : GetError.Report(ex, True, "AdjustPcdCommandList")
         End Try
     End Sub
     Sub ReleasePcd()
@@ -522,7 +522,7 @@ Module Mdl_PCDMIS
                 ' which completes at once.
                 Return Await Task.FromResult(Of ObservableCollection(Of Models.ClsSource))(finalSourceList).ConfigureAwait(False)
             End If
-        Catch ex As Exception : GetError.p(ex, True, "GetPcdValues")
+        Catch ex As Exception : GetError.Report(ex, True, "GetPcdValues")
         Finally
             If Pcd?.App IsNot Nothing Then Pcd.App.Visible = True
             ChangeCulture(UICulture)

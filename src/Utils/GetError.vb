@@ -11,7 +11,7 @@ Module GetError
     ''' The debugger steps over this method rather than into it.
     ''' </summary>
     <DebuggerStepThrough()> _
-     Public Sub p(exception As Exception, Optional showMsg As Boolean = True,
+     Public Sub Report(exception As Exception, Optional showMsg As Boolean = True,
                                      <CallerMemberName> Optional prcName As String = Nothing)
         Dim ThisMethod As String = (New StackTrace).GetFrame(0).GetMethod.Name
 

@@ -20,7 +20,7 @@ Module Mdl_Functions
     Public MessageBox As IMessageBoxService = ServiceContainer.GetService(Of IMessageBoxService)()
 
     ''' <summary>
-    ''' Set only in CanLoad and read by LangString and GetError.p.
+    ''' Set only in CanLoad and read by LangString and GetError.Report.
     ''' </summary>
     Public UICulture As String
     Public SettingsFile As String
@@ -110,7 +110,7 @@ Module Mdl_Functions
         Catch uax As UnauthorizedAccessException
             MessageBox.Show(uax.Message, ThisMethod, MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.Close)
         Catch ex As Exception
-            GetError.p(ex)
+            GetError.Report(ex)
         End Try
         Return False
     End Function
@@ -139,7 +139,7 @@ Module Mdl_Functions
             End If
             Return True
         Catch ex As Exception
-            GetError.p(ex)
+            GetError.Report(ex)
         End Try
         Return False
     End Function
@@ -166,7 +166,7 @@ Module Mdl_Functions
                 JsonHandling.WriteJsonFile(SettingsFile, appRoot)
             End If
         Catch ex As Exception
-            GetError.p(ex)
+            GetError.Report(ex)
         End Try
     End Sub
     Public Sub InitArgs()

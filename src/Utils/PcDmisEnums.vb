@@ -208,7 +208,7 @@ Public Class PcDmisEnums
       End If
       Return ClassDimsList
     Catch ex As Exception
-      GetError.p(ex, True, "DimensionCommand")
+      GetError.Report(ex, True, "DimensionCommand")
     End Try
     Return New List(Of ClassDimension)
   End Function
@@ -248,7 +248,7 @@ Public Class PcDmisEnums
 
       End If
     Catch ex As Exception
-      GetError.p(ex, True, "GetRefFeatID")
+      GetError.Report(ex, True, "GetRefFeatID")
     End Try
     Return ""
   End Function
@@ -265,7 +265,7 @@ Public Class PcDmisEnums
       tmpVal = tmpVal.Replace(ChrW(8203), "")
       Return tmpVal
     Catch ex As Exception
-      GetError.p(ex, True, sname)
+      GetError.Report(ex, True, sname)
     End Try
     Return ""
 
@@ -410,7 +410,7 @@ Public Class PcDmisEnums
       Return ClassDimsList
     Catch ex As Exception
 
-      GetError.p(ex, True, "GetGeoTolValues")
+      GetError.Report(ex, True, "GetGeoTolValues")
     End Try
     Return New List(Of ClassDimension)
   End Function
@@ -430,7 +430,7 @@ Public Class PcDmisEnums
         If retVal <> "" Then Return retVal
       End If
     Catch ex As Exception
-      GetError.p(ex, True, "CheckVal")
+      GetError.Report(ex, True, "CheckVal")
     End Try
     Return Nothing
   End Function
@@ -479,7 +479,7 @@ Public Class PcDmisEnums
       Return GeoParameters
     Catch ex As Exception
 
-      GetError.p(ex, True, "GeoParamLesen")
+      GetError.Report(ex, True, "GeoParamLesen")
     End Try
     Return Nothing
   End Function
@@ -544,7 +544,7 @@ Public Class PcDmisEnums
           Return ""
       End Select
     Catch ex As Exception
-      GetError.p(ex, True, "GeoDimType")
+      GetError.Report(ex, True, "GeoDimType")
     End Try
     Return ""
   End Function
@@ -559,7 +559,7 @@ Public Class PcDmisEnums
 
       End If
     Catch ex As Exception
-      GetError.p(ex, True, "GetDFExten")
+      GetError.Report(ex, True, "GetDFExten")
     End Try
     Return ""
 

@@ -180,7 +180,7 @@ Public Class MainViewModel
             SelectedSourceItem = Nothing
         Catch ex As Exception
             ' A failed read is shown, and loading and sending are enabled again.
-            GetError.p(ex, True, "AddSource_Execute")
+            GetError.Report(ex, True, "AddSource_Execute")
         Finally
             IsBusy = False
         End Try
@@ -529,7 +529,7 @@ Public Class MainViewModel
                 CleanTarget_Execute(Nothing)
             End If
         Catch ex As Exception
-            GetError.p(ex, True, "SendTrace_Execute")
+            GetError.Report(ex, True, "SendTrace_Execute")
         End Try
 
     End Sub
@@ -589,7 +589,7 @@ Public Class MainViewModel
             End If
 
         Catch ex As Exception
-            GetError.p(ex, True, "GetTracefields")
+            GetError.Report(ex, True, "GetTracefields")
 
         End Try
 

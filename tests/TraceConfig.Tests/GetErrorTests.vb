@@ -24,7 +24,7 @@ Public Class GetErrorTests
 
     <Fact>
     Public Sub ErrorIsLoggedBesideTheSettingsFile()
-        GetError.p(Thrown("routine not found"), False)
+        GetError.Report(Thrown("routine not found"), False)
 
         Assert.Empty(Box.Shown)
         Assert.Contains("routine not found", File.ReadAllText(LogFile))
@@ -34,7 +34,7 @@ Public Class GetErrorTests
     Public Sub ErrorBeforeTheCultureIsSetIsStillLogged()
         Mdl_Functions.UICulture = Nothing
 
-        GetError.p(Thrown("settings could not be loaded"), False)
+        GetError.Report(Thrown("settings could not be loaded"), False)
 
         Assert.Empty(Box.Shown)
         Assert.Contains("settings could not be loaded", File.ReadAllText(LogFile))
@@ -42,8 +42,8 @@ Public Class GetErrorTests
 
     <Fact>
     Public Sub LogHasHeaderAndOneLinePerError()
-        GetError.p(Thrown("first"), False)
-        GetError.p(Thrown("second"), False)
+        GetError.Report(Thrown("first"), False)
+        GetError.Report(Thrown("second"), False)
 
         Dim lines = File.ReadAllLines(LogFile)
         Assert.Equal(3, lines.Length)
@@ -56,7 +56,7 @@ Public Class GetErrorTests
     Public Sub LogOverFiveMiBStartsAgain()
         File.WriteAllText(LogFile, New String("x"c, 5 * 1024 * 1024 + 10))
 
-        GetError.p(Thrown("after"), False)
+        GetError.Report(Thrown("after"), False)
 
         Dim lines = File.ReadAllLines(LogFile)
         Assert.Equal(2, lines.Length)
@@ -65,7 +65,7 @@ Public Class GetErrorTests
 
     <Fact>
     Public Sub ShownErrorNamesTheProcedureAndTheMessage()
-        GetError.p(Thrown("no routine open"), True, "SendTrace_Execute")
+        GetError.Report(Thrown("no routine open"), True, "SendTrace_Execute")
 
         Dim shown = Assert.Single(Box.Shown)
         Assert.StartsWith("<SendTrace_Execute>", shown.Message)
