@@ -25,24 +25,23 @@ Module Mdl_PCDMIS
     ''' </summary>
     Function EqualUserPrivileg(Optional showMsg As Boolean = False) As Boolean
         Try
-            Dim bUserIsAdmin As Boolean = False
+            Dim pcdIsAdmin As Boolean = False
             Dim PcdProcess = Process.GetProcessesByName("PCDLRN")
             If PcdProcess.Length Then
-                Dim pcdUser = PcdProcess(0).MainWindowTitle
-                If String.IsNullOrWhiteSpace(pcdUser) Then Return PcdIsRunning()
+                Dim pcdTitle = PcdProcess(0).MainWindowTitle
+                If String.IsNullOrWhiteSpace(pcdTitle) Then Return PcdIsRunning()
                 Dim AdminNames As New List(Of String) From {
                     "Administrátor", "Administrator", "Administrator", "Administrador", "Administrateur", "Rendszergazda", "Amministratore", "管理者", "관리자", "Beheerder",
                     "Administrator", "Administrador", "Администратор", "Administratör", "Yönetici", "管理员", "管理員"}
                 For Each Name In AdminNames
                     ' Substring match ignoring case, so any title containing one of the localized
                     ' names counts as administrator.
-                    If pcdUser.ToString.ToUpper.Contains(Name.ToUpper) Then
-                        bUserIsAdmin = True
+                    If pcdTitle.ToUpper.Contains(Name.ToUpper) Then
+                        pcdIsAdmin = True
                         Exit For
                     End If
                 Next
-                Dim UserIsAdmin = IsAdmin()
-                If Not bUserIsAdmin.Equals(UserIsAdmin) Then
+                If Not pcdIsAdmin.Equals(IsAdmin()) Then
                     Return False
                 End If
                 Return PcdIsRunning()
@@ -161,9 +160,7 @@ Module Mdl_PCDMIS
             Case True
                 ' Drops bracket groups and appends the loop index: "DIM1[3]" with loopIndex 5
                 ' gives "DIM1[5]".
-                Dim CMtch As String = Regex.Replace(dimID, "\[[^\s\]]*\]", "")
-                Dim newID As String = $"{CMtch}[{loopIndex}]"
-                Return newID
+                Return $"{Regex.Replace(dimID, "\[[^\s\]]*\]", "")}[{loopIndex}]"
             Case Else
                 Return dimID
         End Select

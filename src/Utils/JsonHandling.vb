@@ -52,7 +52,7 @@ Public Module JsonHandling
             Dim json As String = ""
             Using r As New IO.StreamReader(filePath)
                 json = r.ReadToEnd()
-                If json.ToString.Length = 0 Then Return New T
+                If json.Length = 0 Then Return New T
                 Return JsonConvert.DeserializeObject(Of T)(json, New JsonSerializerSettings With {
                     .Error = Sub(se, ev)
                                  ' Marking each error handled makes Json.NET skip members that

@@ -81,7 +81,7 @@ Module Mdl_Functions
                 Return False
             End If
 
-            Dim commonPath As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments).ToString
+            Dim commonPath As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
             Dim newPath As String = Path.Combine(commonPath, "Hexagon\PCDQDAS")
             If Not Directory.Exists(newPath) Then
                 Directory.CreateDirectory(newPath)

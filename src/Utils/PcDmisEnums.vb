@@ -419,10 +419,9 @@ Public Class PcDmisEnums
   ''' for example "A\nB " becomes "B". A blank last line returns Nothing.
   ''' </summary>
   Private Shared Function CheckVal(ByVal sVal As Object) As String
-    Dim IsString As Boolean = True
     Try
 
-      If IsNumeric(sVal) = IsString Then
+      If IsNumeric(sVal) Then
         Return sVal
       Else
         Dim retVal As String = sVal.ToString.Split(ControlChars.Lf)(UBound(sVal.ToString.Split(ControlChars.Lf)))
@@ -569,19 +568,16 @@ Public Class PcDmisEnums
   ''' such as "True" or "False". "0" always returns False, and any conversion failure returns False.
   ''' </summary>
   Private Shared Function IsBoolean(ByVal Mystring As Object) As Boolean
-    Const isNumber As Boolean = False
-    Dim IsString As Boolean = True
     Try
       Select Case IsNumeric(Mystring)
-        Case isNumber
+        Case False
           Dim xx As Boolean = CBool(Mystring)
           Return True
 
-        Case IsString
+        Case True
           Dim y As String = Mystring.ToString
-          If y = CStr(0) Then Return False
-          Dim trueOrFalse As Boolean = True
-          If trueOrFalse = (Mystring = True) OrElse trueOrFalse = (Mystring = False) Then
+          If y = "0" Then Return False
+          If Mystring = True OrElse Mystring = False Then
             Return True
           Else
             Return False

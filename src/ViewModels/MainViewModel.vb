@@ -223,12 +223,12 @@ Public Class MainViewModel
 
     Private Function CanAddTarget() As Boolean
 
-        Dim xx = SelectedSourceItems?.Count > 0
+        Dim hasSelection = SelectedSourceItems?.Count > 0
 
         ' Enabled only while at least one selected dimension has no target for the current name
         ' yet. This is the same duplicate rule that AddTarget_Execute applies, so the button is
         ' off when the command would add nothing.
-        If xx AndAlso Not String.IsNullOrEmpty(CurTraceName) AndAlso xx Then
+        If hasSelection AndAlso Not String.IsNullOrEmpty(CurTraceName) Then
             For Each src In SelectedSourceItems
                 If Not TraceTarget.Any(Function(x) x.Dimension = src.Dimension AndAlso x.KName = CurTraceName) Then
                     Return True
@@ -261,7 +261,7 @@ Public Class MainViewModel
         Dim curMethodName As String = New StackTrace().GetFrame(0).GetMethod().Name
 
         Try
-            If SelectedSourceItems?.Count > 0 AndAlso Not String.IsNullOrWhiteSpace(CurTraceName) AndAlso SelectedSourceItems?.Count > 0 Then
+            If SelectedSourceItems?.Count > 0 AndAlso Not String.IsNullOrWhiteSpace(CurTraceName) Then
                 Select Case CurTraceName
                     Case "K8507/0"
                         If CurTraceValue Is Nothing Then
