@@ -4,12 +4,8 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports System.ComponentModel
 Imports System.Reflection
-Imports System.Windows.Markup.Localizer.BamlLocalizableResource
-Imports System.Linq.Expressions
 Imports TraceConfig.Models
 Imports System.IO
-Imports System.Net.WebRequestMethods
-Imports System.Configuration.ConfigurationManager
 Imports System.Windows.Data
 
 Namespace ViewModels
