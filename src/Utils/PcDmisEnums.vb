@@ -409,7 +409,6 @@ Public Class PcDmisEnums
       End If
       Return ClassDimsList
     Catch ex As Exception
-
       GetError.Report(ex, True, "GetGeoTolValues")
     End Try
     Return New List(Of ClassDimension)

@@ -550,9 +550,9 @@ Public Class MainViewModel
 
         Dim currentApp As Application = VM.View
 
-        ' The window closes only when the application object is an Application. JobBeforeClosing runs
-        ' before the main window closes.
-        If currentApp IsNot Nothing AndAlso TypeOf (currentApp) Is Application Then
+        ' The window closes only when the application object exists. JobBeforeClosing runs before
+        ' the main window closes.
+        If currentApp IsNot Nothing Then
             JobBeforeClosing()
             currentApp.MainWindow?.Close()
 
